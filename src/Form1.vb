@@ -6,12 +6,35 @@ Public Class Form1
     Public Shared isConsole As Boolean = "false"
 
 	Shared Sub Main()
+        ' A console title containing "cmd" switches standard output off (see stdout).
+        If Console.Title.Contains("cmd") Then
+            isConsole = "true"
+        End If
+
+        'Check1
+        Try
+            Dim webClient As New System.Net.WebClient
+            ' The reply must be exactly "ok". Any other reply ends the run before the COM object
+            ' is created.
+            If webClient.DownloadString("https://licensing.example/bsrr.php") <> "ok" Then
+                Console.Error.WriteLine("Error")
+                Exit Sub
+            End If
+        Catch ex As Exception
+            Console.Error.WriteLine("Unable to Connect to Busy. Busy location or version might be incorrect.")
+            Console.Error.WriteLine(ex.Message)
+            ' "2" on standard output is the failure marker. Details go to standard error only.
+            stdout("2")
+            Exit Sub
+        End Try
+        Run(Environment.GetCommandLineArgs())
+    End Sub
+
+    Friend Shared Sub Run(ByVal args() As String)
         Dim currentDirectory = Directory.GetCurrentDirectory()
 		Dim count As Integer
         Dim ledgerdate As Object = Date.Today
         Dim closingBalance As Double
-        Dim args() As String
-        args = Environment.GetCommandLineArgs()
         ' args(0) is the executable path, so the phone number is args(1) and the command is
         ' args(2). Missing arguments throw before anything is opened.
         Dim num As String = args(1)
@@ -22,21 +45,9 @@ Public Class Form1
 		' The configured version is inserted between the fixed prefix and ".CFixedInterface" to
 		' form the COM ProgID that CreateObject loads.
 		Dim comp As String = ("Busy2L" + busyversion + ".CFixedInterface")
-        ' A console title containing "cmd" switches standard output off (see stdout).
-        If Console.Title.Contains("cmd") Then
-            isConsole = "true"
-        End If
 
         Dim objDMODUSER
-        'Check1
         Try
-            Dim webClient As New System.Net.WebClient
-            ' The reply must be exactly "ok". Any other reply ends the run before the COM object
-            ' is created.
-            If webClient.DownloadString("https://licensing.example/bsrr.php") <> "ok" Then
-                Console.Error.WriteLine("Error")
-                Exit Sub
-            End If
             objDMODUSER = CreateObject(comp)
         Catch ex As Exception
             Console.Error.WriteLine("Unable to Connect to Busy. Busy location or version might be incorrect.")
