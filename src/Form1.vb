@@ -191,7 +191,9 @@ Public Class Form1
             mastercode = objDMODUSER.GetRecordsetValue("Select TOP 1 MasterCode from MasterAddressInfo where Mobile='" & num.Replace("'", "''") & "' or Mobile='91" & num.Replace("'", "''") & "' or Mobile='+91" & num.Replace("'", "''") & "'", True)
         Catch ex As Exception
             Console.Error.WriteLine("Error in getting mastercode")
+            Console.Error.WriteLine(ex.Message)
             objDMODUSER.CloseDB()
+            stdout("2")
             Exit Sub
         End Try
         ' No matching mobile number leaves mastercode as Nothing, and every command below is

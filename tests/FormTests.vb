@@ -114,6 +114,14 @@ INSERT INTO ItemSerialNo (VchCode, VchType, SerialNo, Date, WarrantyMonths) VALU
     Public Sub UnknownNumber()
         Assert.Equal("2", Run("1234567890", "balance"))
         Assert.Contains("Number not present in master", errors.ToString())
+        ' A company file without the address table: the lookup itself throws.
+        Using connection As New SqliteConnection("Data Source=comp.db")
+            connection.Open()
+            Call New SqliteCommand("DROP TABLE MasterAddressInfo", connection).ExecuteNonQuery()
+        End Using
+        output.GetStringBuilder().Clear()
+        Assert.Equal("2", Run("9876543210", "balance"))
+        Assert.Contains("Error in getting mastercode", errors.ToString())
     End Sub
 
     <Fact>
