@@ -3,12 +3,12 @@ Imports System.Net
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 Public Class Form1
-    Public Shared isConsole As Boolean = "false"
+    Public Shared isConsole As Boolean = False
 
 	Shared Sub Main()
         ' A console title containing "cmd" switches standard output off (see stdout).
         If Console.Title.Contains("cmd") Then
-            isConsole = "true"
+            isConsole = True
         End If
 
         'Check1
@@ -319,12 +319,11 @@ Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' Writes only when the title check left isConsole False. Always returns Nothing.
+    ''' Writes only when the title check left isConsole False.
     ''' </summary>
-    Shared Function stdout(ByVal num1)
-        If isConsole = "false" Then
-            Console.WriteLine(num1)
+    Shared Sub stdout(ByVal value)
+        If Not isConsole Then
+            Console.WriteLine(value)
         End If
-        Return Nothing
-    End Function
+    End Sub
 End Class
