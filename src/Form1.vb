@@ -208,7 +208,6 @@ Public Class Form1
                     count = objDMODUSER.GetRecordsetValue("Select (Select Sum(Value1) from Tran2 where RecType=1 and MasterCode1=M1.Code) FROM Master1 as M1 Where M1.MasterType=2 and M1.Code=" & mastercode & "", True)
                     ' Both sums become whole numbers before they are added. For example, 100.6 and
                     ' 20.4 give 101 + 20 = 121. Halves round to even, so 2.5 gives 2.
-                    count = Convert.ToInt32(count)
                     folioCount = objDMODUSER.GetRecordsetValue("select Sum(d1) from folio1 where Mastercode=" & mastercode & "", True)
                     folioCount = Convert.ToInt32(folioCount)
 
@@ -259,10 +258,10 @@ Public Class Form1
                 Dim colobj As Object
                 Try
                     colobj = objDMODUSER.GetCollectionObj
-                    colobj.Add(Convert.ToInt32("1"))
+                    colobj.Add(1)
                     colobj.Add(objDMODUSER.Convert2Date("1", jo.SelectToken("ledgerbasemonth"), jo.SelectToken("ledgerbaseyear"), "1"))
                     colobj.Add(ledgerdate)
-                    colobj.Add(Convert.ToInt32("1"))
+                    colobj.Add(1)
                     colobj.Add(objDMODUSER.MasterCode2Name(mastercode))
                     Dim filepath As String
                     filepath = String.Format("{0}\{1}", currentDirectory, num)
