@@ -32,7 +32,7 @@ Public Class Form1
 
     Friend Shared Sub Run(ByVal args() As String)
         Dim currentDirectory = Directory.GetCurrentDirectory()
-		Dim count As Integer
+		Dim tranBalance As Integer
         Dim ledgerdate As Object = Date.Today
         Dim closingBalance As Double
         ' args(0) is the executable path, so the phone number is args(1) and the command is
@@ -140,33 +140,33 @@ Public Class Form1
                 End Try
             End If
         ElseIf type = "getitems" Then
-            Dim partyName
+            Dim itemList
             Try
                 If databaseType = "access" Then
-                    partyName = objDMODUSER.GetRecordsetValuesConcatenated("SELECT Name,Code,D3,CM1 FROM MASTER1 where MasterType=6 and Name Like '*" & args(3).Replace("'", "''") & "*'")
+                    itemList = objDMODUSER.GetRecordsetValuesConcatenated("SELECT Name,Code,D3,CM1 FROM MASTER1 where MasterType=6 and Name Like '*" & args(3).Replace("'", "''") & "*'")
                 Else
-                    partyName = objDMODUSER.GetRecordsetValuesConcatenated("SELECT Name,Code,D3,CM1 FROM MASTER1 where MasterType=6 and Name Like '%" & args(3).Replace("'", "''") & "%'")
+                    itemList = objDMODUSER.GetRecordsetValuesConcatenated("SELECT Name,Code,D3,CM1 FROM MASTER1 where MasterType=6 and Name Like '%" & args(3).Replace("'", "''") & "%'")
                 End If
-                Dim PartyNameArray = Split(partyName, ";")
-                Dim closingBalance_Fi = objDMODUSER.GetRecordsetValue("SELECT Code FROM MASTER1 where Name='11 Warehouse FI - For Sale'", True)
-                Dim closingBalance_Ni = objDMODUSER.GetRecordsetValue("SELECT Code FROM MASTER1 where Name='21 Warehouse Naza - For Sale'", True)
-                For Each item As String In PartyNameArray
+                Dim itemRows = Split(itemList, ";")
+                Dim warehouseCode_Fi = objDMODUSER.GetRecordsetValue("SELECT Code FROM MASTER1 where Name='11 Warehouse FI - For Sale'", True)
+                Dim warehouseCode_Ni = objDMODUSER.GetRecordsetValue("SELECT Code FROM MASTER1 where Name='21 Warehouse Naza - For Sale'", True)
+                For Each item As String In itemRows
                     If item <> "" Then
-                        Dim splitnum = Split(item, ",")
+                        Dim fields = Split(item, ",")
                         ' The item code in field 1 is replaced by the item's closing balance as of
                         ' today.
-                        splitnum(1) = objDMODUSER.GetItemClosingBals(splitnum(1), Date.Today, closingBalance)
+                        fields(1) = objDMODUSER.GetItemClosingBals(fields(1), Date.Today, closingBalance)
                         ' Field 3 (CM1) is a master code. Its name becomes the fourth output
                         ' field.
-                        Dim masterName = objDMODUSER.GetRecordsetValue("SELECT Name from Master1 where Code=" + splitnum(3), True)
+                        Dim masterName = objDMODUSER.GetRecordsetValue("SELECT Name from Master1 where Code=" + fields(3), True)
                         ' IndexOf finds the first copy that has not yet been rewritten, so
                         ' duplicate rows are each replaced once. Writing array elements inside For
                         ' Each is allowed for arrays.
-                        PartyNameArray(Array.IndexOf(PartyNameArray, item)) = splitnum(0) + "," + splitnum(1) + "," + splitnum(2) + "," + masterName
+                        itemRows(Array.IndexOf(itemRows, item)) = fields(0) + "," + fields(1) + "," + fields(2) + "," + masterName
                     End If
                 Next
                 Dim vstr As String = ""
-                For Each item As String In PartyNameArray
+                For Each item As String In itemRows
                     If item <> "" Then
                         vstr = vstr + item & ";"
                     End If
@@ -204,14 +204,15 @@ Public Class Form1
         Else
             If type = "balance" Then
                 Try
-                    Dim folioCount
-                    count = objDMODUSER.GetRecordsetValue("Select (Select Sum(Value1) from Tran2 where RecType=1 and MasterCode1=M1.Code) FROM Master1 as M1 Where M1.MasterType=2 and M1.Code=" & mastercode & "", True)
-                    ' Both sums become whole numbers before they are added. For example, 100.6 and
-                    ' 20.4 give 101 + 20 = 121. Halves round to even, so 2.5 gives 2.
-                    folioCount = objDMODUSER.GetRecordsetValue("select Sum(d1) from folio1 where Mastercode=" & mastercode & "", True)
-                    folioCount = Convert.ToInt32(folioCount)
+                    Dim folioBalance
+                    tranBalance = objDMODUSER.GetRecordsetValue("Select (Select Sum(Value1) from Tran2 where RecType=1 and MasterCode1=M1.Code) FROM Master1 as M1 Where M1.MasterType=2 and M1.Code=" & mastercode & "", True)
+                    ' tranBalance is an Integer, so both sums become whole numbers before they are
+                    ' added. For example, 100.6 and 20.4 give 101 + 20 = 121. Halves round to even,
+                    ' so 2.5 gives 2.
+                    folioBalance = objDMODUSER.GetRecordsetValue("select Sum(d1) from folio1 where Mastercode=" & mastercode & "", True)
+                    folioBalance = Convert.ToInt32(folioBalance)
 
-                    stdout(count + folioCount)
+                    stdout(tranBalance + folioBalance)
                 Catch ex As Exception
                     objDMODUSER.CloseDB()
                     stdout("2")
